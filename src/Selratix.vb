@@ -112,7 +112,7 @@ Public Class Selratix
             Else : ClientName = Setup.GetClientName(Con)
             End If
             ErrorSeq = "11"
-            Dim ArchiveFileName As String = Print_FilePath & "\" & TransactionNumber & ".txt"
+            Dim ArchiveFileName As String = Path.Combine(Print_FilePath, TransactionNumber & ".txt")
             ' FileMode.Create truncates an existing file, so printing the same bill again replaces
             ' it.
             Dim fs As New FileStream(ArchiveFileName, FileMode.Create, FileAccess.Write, FileShare.Write)
