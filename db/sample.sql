@@ -15,7 +15,8 @@ INSERT INTO Terms VALUES (1, 1, 1, 'Subject to Chennai jurisdiction'), (1, 1, 2,
 INSERT INTO BillHeaders VALUES
     ('2026-12-01', 'A', 125, 1, 'Ravi Kumar', 0, 250, 50),
     ('2026-12-01', 'A', 126, 1, 'Meena S', 30, 400, 40),
-    ('2026-12-02', 'B', 1, 2, '', 0, 120, 0);
+    ('2026-12-02', 'B', 1, 2, '', 0, 120, 0),
+    ('2026-12-03', 'C', 1, 9, '', 0, 0, 0); -- store 9 does not exist
 
 INSERT INTO BillLines VALUES
     ('2026-12-01', 'A', 125, 1, 1, 'Basmati Rice 5kg', 245, 1, 245, NULL, 'A', 5, 0, 260, 245),

@@ -1,6 +1,4 @@
 Imports Fennoren.Shopaid.Interfaces
-Imports Fennoren.Shopaid.Data4Sql
-Imports Fennoren.Web.Help
 
 ''' <summary>
 ''' Prints bills of db/sample.sql through IBillPrint, as the POS program does, into a fresh folder.
@@ -61,15 +59,6 @@ Public Class SelratixTests
     <Fact>
     Sub FailuresReturnTheStepAndWriteNoFile()
         Assert.EndsWith("Error For Selratix : 5", Print(1, #12/1/2026#, "A", 999, "Invoice"))
-        Using Con As DbConnection = Helper.GetConnection, Cmd As DbCommand = Con.CreateCommand
-            Con.Open()
-            Cmd.CommandText = "INSERT INTO BillHeaders (BillDate, Series, BillNumber, StoreCode) VALUES (@BDate, @BSeries, @BNumber, @SCode) ON CONFLICT DO NOTHING"
-            Cmd.Parameters.Add(Factory.CreateParameter(Con, "BDate", #12/3/2026#))
-            Cmd.Parameters.Add(Factory.CreateParameter(Con, "BSeries", "C"))
-            Cmd.Parameters.Add(Factory.CreateParameter(Con, "BNumber", 1))
-            Cmd.Parameters.Add(Factory.CreateParameter(Con, "SCode", 9))
-            Cmd.ExecuteNonQuery()
-        End Using
         Dim Result As String = Print(9, #12/3/2026#, "C", 1, "Invoice")
         Assert.Contains("ssp_GetStoreDetails4PrintOut", Result)
         Assert.EndsWith("Error For Selratix : 8", Result)
