@@ -44,6 +44,8 @@ Public Class Selratix
         Dim testSplit() As String
         Dim Seqno As Integer
         Dim ErrorSeq As String = ""
+        Dim fs As FileStream = Nothing
+        Dim srWriter As StreamWriter = Nothing
         Try
             ErrorSeq = "1"
             If System.IO.Directory.Exists(Print_FilePath) = False Then
@@ -53,7 +55,8 @@ Public Class Selratix
             ' This overwrites Print_Type, and so the Type property. "Bill" becomes "InvoiceCopy"
             ' and anything else becomes "TAX INVOICE". The cash drawer check and the title line
             ' below read the rewritten value. A second call on the same instance turns
-            ' "InvoiceCopy" into "TAX INVOICE".
+            ' "InvoiceCopy" into "TAX INVOICE". The caller's value is kept for the test print check.
+            Dim CallerType As String = Print_Type
             If Print_Type = "Bill" Then
                 Print_Type = "InvoiceCopy"
             Else : Print_Type = "TAX INVOICE"
@@ -115,8 +118,8 @@ Public Class Selratix
             Dim ArchiveFileName As String = Path.Combine(Print_FilePath, TransactionNumber & ".txt")
             ' FileMode.Create truncates an existing file, so printing the same bill again replaces
             ' it.
-            Dim fs As New FileStream(ArchiveFileName, FileMode.Create, FileAccess.Write, FileShare.Write)
-            Dim srWriter As New StreamWriter(fs)
+            fs = New FileStream(ArchiveFileName, FileMode.Create, FileAccess.Write, FileShare.Write)
+            srWriter = New StreamWriter(fs)
 
             ErrorSeq = "12"
 
@@ -203,8 +206,8 @@ Public Class Selratix
             ErrorSeq = "18"
             'TestPrint
             Dim incrementValue As Integer
-            If Print_Type.Substring(0, 3) = "Tes" Then
-                testSplit = Print_Type.Split("|")
+            If Left(CallerType, 3) = "Tes" Then
+                testSplit = CallerType.Split("|")
                 FontStyle = testSplit(0)
                 incrementValue = Convert.ToInt32(testSplit(1))
                 Type = "TestPrint"
@@ -296,7 +299,7 @@ Public Class Selratix
                 ' wider.
                 srWriter.WriteLine("Total Amount : ".PadLeft(33) & Format(TotalAmount, "FIXED").PadLeft(7))
             Else
-                srWriter.WriteLine("Grand Total  : ".PadLeft(33) & Format(TotalAmount, "FIXED").PadLeft(7))
+                srWriter.WriteLine("Grand Total  : ".PadLeft(33) & Format(TotalAmount - Math.Abs(CreditAmount), "FIXED").PadLeft(7))
             End If
 
             If CreditAmount <> 0 Then
@@ -381,6 +384,10 @@ Public Class Selratix
             ' naming the last step reached, while success returns "1".
             PrintResult = Helper.FormatErrorMessage(ex, ErrorMsgFormat.Detailed) & " - Error For Selratix : " & ErrorSeq
         Finally
+            ' Every print, a failed one too, releases its file and connection.
+            If srWriter IsNot Nothing Then srWriter.Close()
+            If fs IsNot Nothing Then fs.Close()
+            If Con IsNot Nothing Then Con.Close()
         End Try
         Return PrintResult
     End Function

@@ -24,7 +24,10 @@ Public Class SelratixTests
 
     <Fact>
     Sub BillPrintsInvoiceCopy()
-        Assert.Equal("1", Print(1, #12/1/2026#, "A", 125, "Bill"))
+        ' The POS program prints many bills in one run; each print gives its connection back.
+        For Count = 1 To 100
+            Assert.Equal("1", Print(1, #12/1/2026#, "A", 125, "Bill"))
+        Next
         Dim Bill As String() = Lines("A125.txt")
         Assert.StartsWith(ChrW(27) & "G", Bill(0))
         Assert.Equal("InvoiceCopy", Bill(4))
@@ -54,6 +57,7 @@ Public Class SelratixTests
         Bill = Lines("B1.txt")
         Assert.Equal(ChrW(27) & "G           Green Leaf Retail", Bill(0))
         Assert.Equal("-641001", Bill(1))
+        Assert.Contains("Grand Total  :  110.00", Bill)
     End Sub
 
     <Fact>
