@@ -15,32 +15,22 @@ Public Class Selratix
     Private Print_TransactionSeries, Print_Type, Print_FilePath, Print_Mode As String
     Private PrintResult As String = "1"
     Private Con As DbConnection
-    Private Cmd As DbCommand
-    Private ParentFolderName As String
     Private ParamTable As Hashtable
     ''' <summary>
     ''' Builds the receipt file for one bill, identified by date, series, number and store code, and
     ''' returns PrintResult.
     ''' </summary>
     Public Function CreatePrint() As Object Implements Fennoren.Shopaid.Interfaces.IBillPrint.CreatePrint
-        Dim Temp As New XmlDocument
-        Dim TotalAmount, GrandTotal, CreditAmount, TlQuantity, ProdPDiscount, TotalProdMRPDiscount As Double
+        Dim TotalAmount, CreditAmount As Double
         Dim TotalAmount_Quantity As Integer
         Dim compSpace As Integer = 40
         Dim tempChar As String = ""
-        Dim tempChar2 As String = ""
-        Dim Discount As String
-        Dim DisPercentage, DiscountAmount As Double
-        Dim DisPercentageSeq, TlQty, TlTaxAmount As Integer
-        Dim Pdiscount, ExpiryCheck, ExpiryDate, TaxSign, TaxSplit() As String
-        Dim ProPDiscount, TlPDiscount, TLMRP, TlDiscounts, ProMRPDiscount, TLMRPDiscount As Double
-        Dim curr, curr2, itemRowHeader, itemRowFooter As String
-        Dim TotalItem As Integer
+        Dim DisPercentage As Double
+        Dim ExpiryCheck As String
+        Dim ProPDiscount, ProMRPDiscount, TLMRPDiscount As Double
+        Dim itemRowHeader, itemRowFooter As String
 
-        Dim flag, ShowBillTime As Integer
-        Dim StrPayModes() As String
         Dim FontStyle As String = ""
-        Dim Result As String
         Dim testSplit() As String
         Dim Seqno As Integer
         Dim ErrorSeq As String = ""
