@@ -125,9 +125,7 @@ Public Class Selratix
                     If Fennoren.Web.Help.Helper.GetOptionValue(2, 154, Print_StoreCode, Con, Nothing) = 0 Then
                         TdShopID = Fennoren.Web.Help.Helper.GetOptionValue(2, 92, Print_StoreCode, Con, Nothing)
                         If TdShopID <> "" Then
-                            Dim TdShopIDSeq As String = Nothing
-                            TdShopIDSeq = Fennoren.Web.Util4BillPrint.BillPrintHelper.GetCashDrawerSeq(TdShopID)
-                            srWriter.WriteLine(TdShopIDSeq)
+                            srWriter.WriteLine(Fennoren.Web.Util4BillPrint.BillPrintHelper.GetCashDrawerSeq(TdShopID))
                         End If
                     End If
                 End If
@@ -168,7 +166,7 @@ Public Class Selratix
 
             'Bill No. and Date line
             str1.Append("Bill No: " & TransactionNumber.PadRight(10) & " ")
-            str1.Append(("Date: ".ToString + BillNode.Attributes("BillDate").Value).PadLeft(13))
+            str1.Append(("Date: " + BillNode.Attributes("BillDate").Value).PadLeft(13))
             srWriter.WriteLine(str1)
 
             'Bill Name line
@@ -365,7 +363,7 @@ Public Class Selratix
 
             ErrorSeq = "32"
 
-            Fennoren.Web.Help2.Helper2.TermsAndConditions(srWriter, FontStyle, Print_StoreCode, Print_StoreCode, 40)
+            Fennoren.Web.Help2.Helper2.TermsAndConditions(srWriter, FontStyle, Print_StoreCode, Print_StoreCode, compSpace)
             ErrorSeq = "33"
             srWriter.Close()
             fs.Close()
