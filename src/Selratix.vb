@@ -86,7 +86,7 @@ Public Class Selratix
 
             ErrorSeq = "7"
             Dim StoreContent As String = Fennoren.Web.Help.Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", Print_StoreCode)
-            Dim StoreCode As XmlNode
+            Dim StoreNode As XmlNode
             Dim ClientName As String
             ErrorSeq = "8"
             ' Any content without a StoreDetails element is taken as the procedure's error text
@@ -94,14 +94,14 @@ Public Class Selratix
             If StoreContent.Contains("<StoreDetails>") Then
                 Dim XDoc1 As New XmlDocument
                 XDoc1.LoadXml(StoreContent)
-                StoreCode = XDoc1.DocumentElement.SelectSingleNode("//StoreDetails/Store")
+                StoreNode = XDoc1.DocumentElement.SelectSingleNode("//StoreDetails/Store")
             Else : Throw New ApplicationException(StoreContent & " - ssp_GetStoreDetails4PrintOut")
             End If
 
             ErrorSeq = "9"
             ' An empty brand name falls back to the client name from setup.
-            If StoreCode.Attributes("StoreBrandName").Value <> String.Empty Then
-                ClientName = StoreCode.Attributes("StoreBrandName").Value
+            If StoreNode.Attributes("StoreBrandName").Value <> String.Empty Then
+                ClientName = StoreNode.Attributes("StoreBrandName").Value
             Else : ClientName = Setup.GetClientName(Con)
             End If
             ErrorSeq = "11"
@@ -138,11 +138,11 @@ Public Class Selratix
             Dim CityZip As New System.Text.StringBuilder
             ' City is compared as a number, so it must hold a numeric value. 0 leaves the city
             ' name out, and the line then starts with the pincode dash.
-            If StoreCode.Attributes("City").Value <> 0 Then
-                CityZip.Append(StoreCode.Attributes("CityName").Value)
+            If StoreNode.Attributes("City").Value <> 0 Then
+                CityZip.Append(StoreNode.Attributes("CityName").Value)
             End If
-            If StoreCode.Attributes("Pincode").Value <> "" Then
-                CityZip.Append("-" & StoreCode.Attributes("Pincode").Value)
+            If StoreNode.Attributes("Pincode").Value <> "" Then
+                CityZip.Append("-" & StoreNode.Attributes("Pincode").Value)
             End If
 
             srWriter.WriteLine(CityZip.ToString.PadLeft((compSpace / 2) + (CityZip.ToString.Length / 2)))
@@ -150,14 +150,14 @@ Public Class Selratix
             ErrorSeq = "14"
 
             Dim Landline As New System.Text.StringBuilder
-            If StoreCode.Attributes("LandLine").Value <> "" Then
-                Landline.Append("PH: " & StoreCode.Attributes("LandLine").Value)
+            If StoreNode.Attributes("LandLine").Value <> "" Then
+                Landline.Append("PH: " & StoreNode.Attributes("LandLine").Value)
             End If
 
             ' Only the phone line is cut to 40 columns; the name and email lines are not.
             srWriter.WriteLine(Left(Landline.ToString.PadLeft((compSpace / 2) + (Landline.ToString.Length / 2)), compSpace))
 
-            srWriter.WriteLine(ChrW(27) & "G" & StoreCode.Attributes("Email").Value.PadLeft((compSpace / 2) + (StoreCode.Attributes("Email").Value.Length / 2)))
+            srWriter.WriteLine(ChrW(27) & "G" & StoreNode.Attributes("Email").Value.PadLeft((compSpace / 2) + (StoreNode.Attributes("Email").Value.Length / 2)))
 
             srWriter.WriteLine(Type.PadLeft((compSpace / 2) + (Type.Length / 2)))
 
