@@ -25,7 +25,7 @@ Public Class Selratix
         Dim TotalAmount_Quantity As Integer
         Dim compSpace As Integer = 40
         Dim tempChar As String = ""
-        Dim DisPercentage As Double
+        Dim BillDiscount As Double
         Dim ExpiryCheck As String
         Dim ProPDiscount, ProMRPDiscount, TLMRPDiscount As Double
         Dim itemRowHeader, itemRowFooter As String
@@ -280,9 +280,9 @@ Public Class Selratix
 
             ErrorSeq = "27"
 
-            'Before the addition of amount function, updating the DiscountAmount into a variable called DisPercentage.
-            DisPercentage = Format(Format(Val(BillNode.Attributes("DiscountAmount").Value), "FIXED") - Format(ProPDiscount, "FIXED"), "FIXED")
-            If DisPercentage <> 0 Then
+            'Before the addition of amount function, updating the DiscountAmount into a variable called BillDiscount.
+            BillDiscount = Format(Format(Val(BillNode.Attributes("DiscountAmount").Value), "FIXED") - Format(ProPDiscount, "FIXED"), "FIXED")
+            If BillDiscount <> 0 Then
                 ' 33 + 7 fills 40 columns; amounts of eight or more characters push the line
                 ' wider.
                 srWriter.WriteLine("Total Amount : ".PadLeft(33) & Format(TotalAmount, "FIXED").PadLeft(7))
@@ -296,10 +296,10 @@ Public Class Selratix
 
             ErrorSeq = "28"
 
-            If DisPercentage <> 0 Then
+            If BillDiscount <> 0 Then
                 If Val(BillNode.Attributes("DiscountAmount").Value) <> 0 Then
                     ' 27 + 13 also fills the 40 columns.
-                    srWriter.WriteLine("Discount     : ".PadLeft(27) & CStr(DisPercentage).PadLeft(13))
+                    srWriter.WriteLine("Discount     : ".PadLeft(27) & CStr(BillDiscount).PadLeft(13))
                 End If
                 ' 18 spaces, then 14 dashes, rule off the amount column before the net total.
                 srWriter.Write("".PadLeft(18))
